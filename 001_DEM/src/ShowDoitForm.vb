@@ -1,0 +1,50 @@
+Imports System.Drawing.Printing
+Imports System.IO
+
+Public Class ShowDoitForm
+
+
+    ''' <summary>
+    ''' End stops the whole program at once, not just this form, so no closing events run.
+    ''' </summary>
+    Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
+        End
+    End Sub
+
+    Private Sub ShowDoitForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Me.Text = Me.Text + Mainform.DEMVersion
+        Dim args() As String
+        args = System.Environment.GetCommandLineArgs
+        ' Expects the job file path as the first argument; args(0) is the program's own path, so
+        ' starting without one throws here.
+        TextBox1.Text = File.ReadAllText(args(1))
+    End Sub
+
+
+    Private Sub btnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrint.Click
+        Me.PrintDocument1.Print()
+    End Sub
+
+
+    'Handles the PrintPage event for the PrintDocument control
+    Private Sub PrintDocument1_PrintPage(ByVal sender As System.Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
+        ' Draw a file
+        e.Graphics.DrawString(TextBox1.Text, New Font("Arial", 10), Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top, New StringFormat())
+    End Sub
+
+    Private Sub TextBox2_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox2.Leave
+        ' Send Mail stays hidden until the address box is left holding some text.
+        If TextBox2.Text.Length > 0 Then
+            btnSendMail.Visible = True
+        End If
+
+    End Sub
+
+    Private Sub btnSendMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSendMail.Click
+        'Define the webservice used in BRIVALIO dll
+        Dim useBRIVALIOnew As New Peltaro.Service1
+        useBRIVALIOnew.SendMailByTalraLioForBRIVALIO(TextBox2.Text, TextBox1.Text + Environment.NewLine + Mainform.DEMVersion, "Doit file, error in application")
+
+    End Sub
+
+End Class
