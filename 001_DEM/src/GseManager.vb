@@ -389,8 +389,8 @@ Public Class GseManager
             sb.Append(" /gsecompare")
         End If
 
-        ' Viewer is quoted because ClientPath may contain spaces.
-        ErrorMessage = DordeRix.ProcessHandler.StartMyProcess("""" & Viewer & """", sb.ToString, ClientPath, True)
+        ' Viewer goes apart from the arguments, so spaces in ClientPath need no quotes.
+        ErrorMessage = DordeRix.ProcessHandler.StartMyProcess(Viewer, sb.ToString, ClientPath, True)
 
         Return ErrorMessage
     End Function

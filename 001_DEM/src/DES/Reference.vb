@@ -219,6 +219,18 @@ Namespace DES
         End Function
     End Class
     
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")>  _
+    Public Delegate Sub CopyScenarioFilesCompletedEventHandler(ByVal sender As Object, ByVal e As CopyScenarioFilesCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")>  _
+    Public Delegate Sub SaveChecksumInDbCompletedEventHandler(ByVal sender As Object, ByVal e As SaveChecksumInDbCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")>  _
+    Public Delegate Sub ChangeFolderCompletedEventHandler(ByVal sender As Object, ByVal e As ChangeFolderCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433")>  _
+    Public Delegate Sub GetModelserverCompletedEventHandler(ByVal sender As Object, ByVal e As GetModelserverCompletedEventArgs)
+    
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code")>  _
