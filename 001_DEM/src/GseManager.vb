@@ -332,14 +332,15 @@ Public Class GseManager
     End Function
 
     ''' <summary>
-    ''' GetFullPath resolves ".." before the comparison. The separator is appended so that
+    ''' Backslashes become the platform's separator, and GetFullPath resolves ".." before the
+    ''' comparison. The separator is appended so that
     ''' "C:\A\Scenarios" does not also match "C:\A\ScenariosX\f.gdx". The comparison ignores case,
     ''' as Windows paths do.
     ''' </summary>
     Private Function IsInsideFolder(ByVal ABasePath As String, ByVal APath As String) As Boolean
-        Dim BaseFull As String = Path.GetFullPath(ABasePath)
+        Dim BaseFull As String = Path.GetFullPath(ABasePath.Replace("\"c, Path.DirectorySeparatorChar))
         If Not BaseFull.EndsWith(Path.DirectorySeparatorChar.ToString) Then BaseFull &= Path.DirectorySeparatorChar
-        Return Path.GetFullPath(APath).StartsWith(BaseFull, StringComparison.OrdinalIgnoreCase)
+        Return Path.GetFullPath(APath.Replace("\"c, Path.DirectorySeparatorChar)).StartsWith(BaseFull, StringComparison.OrdinalIgnoreCase)
     End Function
 
     ''' <summary>

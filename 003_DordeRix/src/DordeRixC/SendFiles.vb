@@ -5,8 +5,8 @@ Namespace Global.DordeRixC
     ''' </summary>
     Public Class SendFiles
         ''' <summary>
-        ''' Writes every File element below aXMLNode (or aXMLNode itself) into aFilePath, so a node
-        ''' wrapped in a web service result element works too.
+        ''' Writes every File element below aXMLNode (or aXMLNode itself) into aFilePath, made when
+        ''' missing, so a node wrapped in a web service result element works too.
         ''' </summary>
         Public Shared Sub GetFiles(ByVal aXMLNode As System.Xml.XmlNode, ByVal aFilePath As String)
             Dim fileNodes As New List(Of System.Xml.XmlNode)
@@ -14,6 +14,7 @@ Namespace Global.DordeRixC
             For Each aFileNode As System.Xml.XmlNode In aXMLNode.SelectNodes(".//File")
                 fileNodes.Add(aFileNode)
             Next
+            System.IO.Directory.CreateDirectory(aFilePath)
             For Each aFileNode As System.Xml.XmlNode In fileNodes
                 Dim aFileName As String = System.IO.Path.GetFileName(aFileNode.Attributes("Name").Value)
                 System.IO.File.WriteAllBytes(System.IO.Path.Combine(aFilePath, aFileName), Convert.FromBase64String(aFileNode.InnerText))
