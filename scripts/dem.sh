@@ -1,12 +1,14 @@
 #!/usr/bin/env bash
 # Starts DEM on a DoIt file: bash scripts/dem.sh DOIT_FILE [DATA_FOLDER]
-# with the model centre's services stand-in on DATA_FOLDER (example/dem/data by default), the mail
+# with the model centre's services stand-in on DATA_FOLDER (by default /tmp/dem-data, a copy of
+# example/dem/data made when it is missing), the mail
 # relay stand-in (mails into /tmp/dem-mail/new) and a PDF printer (into ~/PDF) where they are not
 # running. DEM runs from 001_DEM/src/bin/Debug/net48, with the viewer and merge tool stand-ins.
 set -e
 doit=$(realpath "$1")
 cd "$(dirname "$0")/.."
-data=$(realpath "${2:-example/dem/data}")
+[ -n "$2" ] || [ -d /tmp/dem-data ] || cp -r example/dem/data /tmp/dem-data
+data=$(realpath "${2:-/tmp/dem-data}")
 source scripts/setup.sh
 if ! dpkg -s cups printer-driver-cups-pdf >/dev/null 2>&1; then
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq cups printer-driver-cups-pdf >/dev/null
