@@ -333,9 +333,8 @@ Public Class GseManager
 
     ''' <summary>
     ''' Backslashes become the platform's separator, and GetFullPath resolves ".." before the
-    ''' comparison. The separator is appended so that
-    ''' "C:\A\Scenarios" does not also match "C:\A\ScenariosX\f.gdx". The comparison ignores case,
-    ''' as Windows paths do.
+    ''' comparison. The separator is appended so that "C:\A\Scenarios" does not also match
+    ''' "C:\A\ScenariosX\f.gdx". The comparison ignores case, as Windows paths do.
     ''' </summary>
     Private Function IsInsideFolder(ByVal ABasePath As String, ByVal APath As String) As Boolean
         Dim BaseFull As String = Path.GetFullPath(ABasePath.Replace("\"c, Path.DirectorySeparatorChar))
