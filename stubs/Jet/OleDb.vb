@@ -21,7 +21,7 @@ Namespace Global.System.Data.OleDb
     Public Class OleDbConnection
         Implements IDisposable
 
-        Friend Const DatabaseHeader As String = "JET TEXT DATABASE"
+        Private Const DatabaseHeader As String = "JET TEXT DATABASE"
         Private _connectionString As String = ""
 
         Public Sub New()
