@@ -59,6 +59,10 @@ Public Class DordeRixTests
         Assert.False(gref.LoadFile(_files.Write("set.gref", GrefText.Replace("""region,crop""", """region,soil"""))))
         Assert.StartsWith("File can't be loaded, reason: ", gref.ErrorString)
         Assert.Equal(0, gref.Parameters.Count)
+
+        gref = New GREF
+        Assert.False(gref.LoadFile(Path.Combine(_files.Folder, "none.gref")))
+        Assert.True(gref.LoadFile(_files.Write("test.gref", GrefText)))
     End Sub
 
     <Fact>
@@ -70,6 +74,12 @@ Public Class DordeRixTests
         Dim table As DataTable = gdx.CreateDataTableFor("yield")
         Assert.Equal("dim_1,dim_2,value", String.Join(",", Array.ConvertAll(table.Columns.Cast(Of DataColumn).ToArray(), Function(c) c.ColumnName)))
         Assert.Equal(New Object() {"NL", "POT", 40.0}, table.Rows(1).ItemArray)
+
+        Assert.Equal(-1, gdx.GetRecordCountFor("absent"))
+        Assert.Equal("error retrieving parameter absent", gdx.ErrorString)
+        Assert.Equal(1, gdx.getParametersNames().Count)
+        gdx.Close()
+        Assert.Equal(4, gdx.GetRecordCountFor("yield"))
         gdx.Close()
     End Sub
 
@@ -104,6 +114,11 @@ Public Class DordeRixTests
         data.GetViewForParameter("yield", filter)
         Assert.Equal("region IN ('Netherlands') AND crop IN ('Wheat','POT','O''Neil') ", data.GridDataview.RowFilter)
         Assert.Equal(2, data.GridDataview.Count)
+
+        Dim naked As New GDXDataSet(_files.Write("test.gdx", GdxText))
+        naked.GetViewForParameter("yield", New Dictionary(Of Integer, ArrayList) From {{1, New ArrayList From {"WHT"}}})
+        Assert.Equal("dim_2 IN ('WHT') ", naked.GridDataview.RowFilter)
+        Assert.Equal(2, naked.GridDataview.Count)
     End Sub
 
     <Fact>
@@ -114,11 +129,11 @@ Public Class DordeRixTests
         Assert.Equal("cereal", xml.SelectSingleNode("/Dimensions/Dimension[DimensionName='crop']/Dimensions/Dimension/DimensionName").InnerText)
         Assert.Equal("4", xml.SelectSingleNode("//Element[ElementName='POT']/ElementID").InnerText)
 
-        Dim naked As New GDXDataSet(_files.Write("test.gdx", GdxText))
+        Dim naked As New GDXDataSet(_files.Write("test.gdx", GdxText.Replace("BE", "B&E")))
         naked.GetDatableForParameter("yield")
         xml.LoadXml(naked.GetDimensionsXMLFileFor("yield"))
         Assert.Equal("dim_1", xml.SelectSingleNode("/Dimensions/Dimension/DimensionName").InnerText)
-        Assert.Equal("NL,BE", String.Join(",", Array.ConvertAll(xml.SelectNodes("/Dimensions/Dimension[1]//ElementName").Cast(Of Xml.XmlNode).ToArray(), Function(n) n.InnerText)))
+        Assert.Equal("NL,B&E", String.Join(",", Array.ConvertAll(xml.SelectNodes("/Dimensions/Dimension[1]//ElementName").Cast(Of Xml.XmlNode).ToArray(), Function(n) n.InnerText)))
     End Sub
 
     <Fact>

@@ -74,8 +74,10 @@ Public Class GDX
     Public Function GetRecordCountFor(ByVal ParameterName As String) As Integer
         Dim NrOfRecords As Integer = -1
         ' Starting a string read reports the record count through NrOfRecords, and
-        ' CreateDataTableFor builds a table only when the count is not negative.
-        Dim Found As Integer = gdxdatareadstrstart(GDXPointer, Parameters(ParameterName).Id, NrOfRecords)
+        ' CreateDataTableFor builds a table only when the count is not negative. A name absent
+        ' from the file gives -1 and the error message.
+        Dim Found As Integer = 0
+        If Parameters.ContainsKey(ParameterName) Then Found = gdxdatareadstrstart(GDXPointer, Parameters(ParameterName).Id, NrOfRecords)
         If Found = 0 Then ErrorString = "error retrieving parameter " & ParameterName.ToString()
         Return NrOfRecords
     End Function
@@ -89,14 +91,16 @@ Public Class GDX
                 gdxopenread(GDXPointer, GDXFileName, errnum)
                 If errnum <> 0 Then
                     ErrorString = "Error openread GDX file: errnum = " & errnum.ToString()
+                    ' The handle of a failed open is released; the next call creates a new one.
+                    Close()
                 End If
             Else
                 ErrorString = "Error Creating GDXfileread "
             End If
+            ' The open state follows this open's result, so a message that a later call leaves in
+            ' ErrorString does not close the object.
+            isOpen = ErrorString.Length() = 0
         End If
-        ' The open state follows ErrorString, so any message left in it keeps the object closed
-        ' and the next call creates a new instance.
-        isOpen = ErrorString.Length() = 0
     End Sub
 
     Public Function getParametersNames() As Dictionary(Of String, ParameterInfo)
@@ -105,7 +109,7 @@ Public Class GDX
 
         Dim pars As New Dictionary(Of String, ParameterInfo)
         OpenGDX()
-        If ErrorString.Length() <> 0 Then Return pars
+        If Not isOpen Then Return pars
         gdxsysteminfo(GDXPointer, nSyms, nElements)
         ' Symbols are numbered from 1, and Id keeps that number for later reads.
         For i As Integer = 1 To nSyms
@@ -171,5 +175,8 @@ Public Class GDX
         If GDXPointer = IntPtr.Zero Then Return
         gdxclose(GDXPointer)
         dllInstance.gdxfree(GDXPointer)
+        ' The next read opens the file again with a new handle.
+        GDXPointer = IntPtr.Zero
+        isOpen = False
     End Sub
 End Class

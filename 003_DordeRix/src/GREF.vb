@@ -101,12 +101,13 @@ Public Class GREF
     End Sub
 
     ''' <summary>
-    ''' Returns False and puts the reason in ErrorString on any failure. ErrorString is not
-    ''' cleared first, so a message left from an earlier load makes the first non-empty line
-    ''' fail. An empty file returns True with nothing loaded.
+    ''' Returns False and puts the reason in ErrorString on any failure. ErrorString is
+    ''' cleared first, so a message left from an earlier load does not fail this one. An empty
+    ''' file returns True with nothing loaded.
     ''' </summary>
     Public Function LoadFile(ByVal aFilename As String) As Boolean
         File = aFilename
+        ErrorString = Nothing
         Try
             Dim setsCompleted As Boolean = False
             ' Encoding.Default is the system ANSI code page, not UTF-8.

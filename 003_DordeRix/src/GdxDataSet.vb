@@ -149,8 +149,9 @@ Public Class GDXDataSet
     ''' <summary>
     ''' Filter keys are dimension positions and the values are the allowed cell values. These
     ''' are descriptions where a definition replaced the codes. {0: [a, b'c], 1: [x]} over sets
-    ''' i and j gives "i IN ('a','b''c') AND j IN ('x') ". An empty filter dictionary makes the
-    ''' Substring below throw.
+    ''' i and j gives "i IN ('a','b''c') AND j IN ('x') ". Without a definition the keys are
+    ''' the positions of the dim_ columns. An empty filter dictionary makes the Substring below
+    ''' throw.
     ''' </summary>
     Public Sub GetViewForParameter(ByVal aParameterName As String, ByVal AFilter As Dictionary(Of Integer, System.Collections.ArrayList))
         GetDatableForParameter(aParameterName)
@@ -160,7 +161,7 @@ Public Class GDXDataSet
         If Not AFilter Is Nothing Then
             Dim Filterstring As String = ""
             For Each aSet As KeyValuePair(Of Integer, ArrayList) In AFilter
-                Dim keyName = GrefDefinition.Parameters(aParameterName).Sets(aSet.Key).Name
+                Dim keyName = GridDataTable.Columns(aSet.Key).ColumnName
                 Filterstring &= keyName & " IN ("
                 For Each selectedDimension As String In aSet.Value
                     ' A single quote is doubled for the RowFilter string literal.
@@ -269,8 +270,8 @@ Public Class GDXDataSet
             value = drow(adatacolumnName).ToString
             If Not foundValues.ContainsKey(value) Then
                 afile.AppendLine("<Element>")
-                afile.AppendLine("<ElementName>" & value & "</ElementName>")
-                afile.AppendLine("<ElementDescription>" & value & "</ElementDescription>")
+                afile.AppendLine("<ElementName>" & ForXML(value) & "</ElementName>")
+                afile.AppendLine("<ElementDescription>" & ForXML(value) & "</ElementDescription>")
                 afile.AppendLine("<ElementID>" & foundElement.ToString & "</ElementID>")
                 afile.AppendLine("</Element>")
                 foundElement += 1

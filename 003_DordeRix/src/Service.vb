@@ -17,6 +17,9 @@ Public Class Service
             client.Send(message)
         Catch ex As Exception
             Return "mail mislukt"
+        Finally
+            message.Dispose()
+            client.Dispose()
         End Try
         Return ""
     End Function
