@@ -104,7 +104,8 @@ Public Class DEMServiceTests
 
         Assert.Equal("changed gdx", File.ReadAllText(Path.Combine(_data, "_scenarioInputs", "changed_12.gdx")))
         Assert.Equal("changed mnu", File.ReadAllText(Path.Combine(_data, "_scenarioInputs", "changed_12.mnu")))
-        Assert.EndsWith("12_Inputs.gdx changed_12.gdx /run /move", File.ReadAllText(Path.Combine(_client, "GDXmerge2.log")).Trim())
+        ' Mono's parsing of the argument string drops the backslashes of .\Scenarios\changed_12.gdx.
+        Assert.EndsWith("12_Inputs.gdx .Scenarioschanged_12.gdx /run /move", File.ReadAllText(Path.Combine(_client, "GDXmerge2.log")).Trim())
         Assert.Equal("1 12 5 .\_ScenarioInputs\12_Inputs.gdx;changed_12.gdx;;; 4 6 3", File.ReadAllText(Path.Combine(_data, "tasks.txt")).Trim())
         Assert.Equal({"12 12_Inputs.gdx 900150983CD24FB0D6963F7D28E17F72", "12 12.mnu " & DordeRix.FileHandler.GetCheckSum(Path.Combine(_scenarios, "12.mnu"))},
                      File.ReadAllLines(Path.Combine(_data, "checksums.txt")))
@@ -112,10 +113,22 @@ Public Class DEMServiceTests
     End Sub
 
     <Fact>
-    Public Sub ChangedFileStaysWhenTheModelServerIsUnknown()
+    Public Sub ChangedFileStaysWhenAStepFails()
         File.WriteAllText(Path.Combine(_scenarios, "changed_13.gdx"), "changed gdx")
         Assert.Equal("Error while getting the model server: no model server for scenario 13", Manager(Scenario(13, "High yield")).ProcessScenarioFiles())
         Assert.True(File.Exists(Path.Combine(_scenarios, "changed_13.gdx")))
+        Assert.False(File.Exists(Path.Combine(_data, "tasks.txt")))
+
+        File.WriteAllText(Path.Combine(_scenarios, "changed_12.gdx"), "changed gdx")
+        Dim mergeTool As String = Path.Combine(_client, "GDXmerge2.exe")
+        File.Move(mergeTool, mergeTool & ".away")
+        Try
+            Assert.Equal("Cannot find the specified file", Manager(Scenario(12, "Base")).ProcessScenarioFiles())
+        Finally
+            File.Move(mergeTool & ".away", mergeTool)
+        End Try
+        Assert.True(File.Exists(Path.Combine(_scenarios, "changed_12.gdx")))
+        Assert.False(File.Exists(Path.Combine(_data, "_scenarioInputs", "changed_12.gdx")))
         Assert.False(File.Exists(Path.Combine(_data, "tasks.txt")))
     End Sub
 

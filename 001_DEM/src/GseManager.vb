@@ -174,10 +174,10 @@ Public Class GseManager
         Dim ErrorMessage As String = ""
         Try
             ' For BaseScenarioID 12 and changed_12.gdx this gives ".\Scenarios\12_Inputs.gdx
-            ' changed_12.gdx /run /move". It is relative to ClientPath, which is passed as the
-            ' working directory.
-            Dim Parameters As String = "." & ClientScenarioPath & BaseScenarioID & "_Inputs.gdx " & AFileName & " /run /move"
-            DordeRix.ProcessHandler.StartMyProcess(ClientPath & "\GDXmerge2.exe", Parameters, ClientPath, True)
+            ' .\Scenarios\changed_12.gdx /run /move". It is relative to ClientPath, which is passed
+            ' as the working directory.
+            Dim Parameters As String = "." & ClientScenarioPath & BaseScenarioID & "_Inputs.gdx ." & ClientScenarioPath & AFileName & " /run /move"
+            ErrorMessage = DordeRix.ProcessHandler.StartMyProcess(ClientPath & "\GDXmerge2.exe", Parameters, ClientPath, True)
 
         Catch ex As Exception
             ErrorMessage = ex.Message

@@ -22,14 +22,23 @@ Public Class ShowDoitForm
 
 
     Private Sub btnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrint.Click
+        PrintedLines = 0
         Me.PrintDocument1.Print()
     End Sub
 
+    'The number of lines of the file printed on earlier pages
+    Private PrintedLines As Integer
 
     'Handles the PrintPage event for the PrintDocument control
     Private Sub PrintDocument1_PrintPage(ByVal sender As System.Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
-        ' Draw a file
-        e.Graphics.DrawString(TextBox1.Text, New Font("Arial", 10), Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top, New StringFormat())
+        ' Draw a file, as many lines as fit on the page
+        Using PrintFont As New Font("Arial", 10), Format As New StringFormat()
+            Dim PageLines As Integer = CInt(Math.Floor(e.MarginBounds.Height / PrintFont.GetHeight(e.Graphics)))
+            Dim Count As Integer = Math.Min(PageLines, TextBox1.Lines.Length - PrintedLines)
+            e.Graphics.DrawString(String.Join(Environment.NewLine, TextBox1.Lines, PrintedLines, Count), PrintFont, Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top, Format)
+            PrintedLines += Count
+        End Using
+        e.HasMorePages = PrintedLines < TextBox1.Lines.Length
     End Sub
 
     Private Sub TextBox2_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox2.Leave
@@ -43,7 +52,11 @@ Public Class ShowDoitForm
     Private Sub btnSendMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSendMail.Click
         'Define the webservice used in BRIVALIO dll
         Dim useBRIVALIOnew As New Peltaro.Service1
-        useBRIVALIOnew.SendMailByTalraLioForBRIVALIO(TextBox2.Text, TextBox1.Text + Environment.NewLine + Mainform.DEMVersion, "Doit file, error in application")
+        Try
+            useBRIVALIOnew.SendMailByTalraLioForBRIVALIO(TextBox2.Text, TextBox1.Text + Environment.NewLine + Mainform.DEMVersion, "Doit file, error in application")
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+        End Try
 
     End Sub
 
