@@ -47,11 +47,11 @@ Public Class ExcelToStarsTests
         Assert.Equal("", Transport(Path.Combine(_data, "population.xls"), Path.Combine(_data, "sample.xls"), _files.Folder, "stars.mdb"))
         Dim database As String() = File.ReadAllLines(Path.Combine(_files.Folder, "stars.mdb"))
         Assert.Equal({"JET TEXT DATABASE",
-                      "table" & vbTab & "population" & vbTab & "region DOUBLE" & vbTab & "area DOUBLE" & vbTab & "farms DOUBLE",
+                      "table" & vbTab & "population" & vbTab & "[region] DOUBLE" & vbTab & "[area] DOUBLE" & vbTab & "[farms] DOUBLE",
                       "row" & vbTab & "population" & vbTab & "1" & vbTab & "1200.5" & vbTab & "30",
                       "row" & vbTab & "population" & vbTab & "2" & vbTab & "800" & vbTab & "21",
                       "row" & vbTab & "population" & vbTab & "3" & vbTab & "950.25" & vbTab & "25",
-                      "table" & vbTab & "sample" & vbTab & "region DOUBLE" & vbTab & "farm DOUBLE" & vbTab & "weight DOUBLE",
+                      "table" & vbTab & "sample" & vbTab & "[region] DOUBLE" & vbTab & "[farm] DOUBLE" & vbTab & "[weight] DOUBLE",
                       "row" & vbTab & "sample" & vbTab & "1" & vbTab & "101" & vbTab & "2.5",
                       "row" & vbTab & "sample" & vbTab & "1" & vbTab & "102" & vbTab & "3",
                       "row" & vbTab & "sample" & vbTab & "2" & vbTab & "201" & vbTab & "1.5"}, database)
@@ -81,9 +81,16 @@ Public Class ExcelToStarsTests
     End Sub
 
     <Fact>
-    Public Sub ColumnWithoutTypeFailsToCreateTheTable()
-        Transport(Path.Combine(_data, "names.xls"), Path.Combine(_data, "sample.xls"), _files.Folder, "stars.mdb")
-        Assert.Equal("Failed to create table population reason: Syntax error in field definition.", _form.TxtError.Text)
-        Assert.DoesNotContain("row" & vbTab & "population", File.ReadAllText(Path.Combine(_files.Folder, "stars.mdb")))
+    Public Sub TextColumnsAndNamesWithSpacesMakeTheTable()
+        Assert.Equal("", Transport(Path.Combine(_data, "names.xls"), Path.Combine(_data, "sample.xls"), _files.Folder, "stars.mdb"))
+        Assert.Contains("table" & vbTab & "population" & vbTab & "[farm name] TEXT" & vbTab & "[area] DOUBLE" & vbTab & "[province] TEXT" & Environment.NewLine &
+                        "row" & vbTab & "population" & vbTab & "North farm" & vbTab & "12.5" & vbTab & "Drenthe", File.ReadAllText(Path.Combine(_files.Folder, "stars.mdb")))
+    End Sub
+
+    <Fact>
+    Public Sub FailedPopulationStopsTheTransport()
+        Dim header As String = Path.Combine(_data, "header.xls")
+        Assert.Equal("Transport " & header & " to Stars failed.", Transport(header, Path.Combine(_data, "sample.xls"), _files.Folder, "stars.mdb"))
+        Assert.DoesNotContain("table" & vbTab & "sample", File.ReadAllText(Path.Combine(_files.Folder, "stars.mdb")))
     End Sub
 End Class

@@ -20,8 +20,7 @@ Public Class ExcelToStars
         TxtError.Text = ""
         ' The filter is set on each click because both Excel buttons share one dialog.
         OpenFileDialog1.Filter = "Excel files|*.xls"
-        OpenFileDialog1.ShowDialog()
-        TxtExcelLand.Text = OpenFileDialog1.FileName
+        If OpenFileDialog1.ShowDialog() = DialogResult.OK Then TxtExcelLand.Text = OpenFileDialog1.FileName
 
     End Sub
 
@@ -73,9 +72,18 @@ Public Class ExcelToStars
 
         'Transport data into new Population database, use OLEDB
         FillDatabase(TxtExcelLand.Text, "population")
+        ' FillDatabase reports a failure only in TxtError, which was cleared above.
+        If TxtError.Text <> "" Then
+            Cursor.Current = System.Windows.Forms.Cursors.Default
+            Exit Sub
+        End If
 
         'Transport data into new Sample database, use OLEDB
         FillDatabase(TxtExcelBin.Text, "sample")
+        If TxtError.Text <> "" Then
+            Cursor.Current = System.Windows.Forms.Cursors.Default
+            Exit Sub
+        End If
 
         System.Windows.Forms.MessageBox.Show("Excel to Stars is ready!" & vbCr & _
                                              "Database " & TxtAccess.Text & "\" & TxtNewDB.Text & " is created.")
@@ -152,8 +160,7 @@ Public Class ExcelToStars
 
         TxtError.Text = ""
         OpenFileDialog1.Filter = "Excel files|*.xls"
-        OpenFileDialog1.ShowDialog()
-        TxtExcelBin.Text = OpenFileDialog1.FileName
+        If OpenFileDialog1.ShowDialog() = DialogResult.OK Then TxtExcelBin.Text = OpenFileDialog1.FileName
 
     End Sub
 
@@ -213,8 +220,13 @@ Public Class ExcelToStars
                     "Database already exists", MessageBoxButtons.YesNo, MessageBoxIcon.Question, _
                     MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
 
-                'Delete database again, but see if the database is still open in Access!!
-                File.Delete(TxtAccess.Text & "\" & TxtNewDB.Text)
+                'Delete database again; it can't be deleted while it is still open in Access
+                Try
+                    File.Delete(TxtAccess.Text & "\" & TxtNewDB.Text)
+                Catch exc As Exception
+                    CanTransportToStars = "database " & TxtNewDB.Text & " can't be deleted: " & exc.Message
+                    Exit Function
+                End Try
 
             Else
                 CanTransportToStars = "a database named " & TxtNewDB.Text & " already exists."
@@ -318,9 +330,9 @@ Public Class ExcelToStars
                   ";Extended Properties=""Excel 8.0;HDR=Yes;"""
 
         Using ExConn As New OleDbConnection(strConn)
-            ' The statement is built up column by column. For example, two Double columns A and B
-            ' give "CREATE TABLE sample(A DOUBLE, B DOUBLE, ", and the last two characters are
-            ' then cut and ")" is added.
+            ' The statement is built up column by column. For example, a Double column A and a text
+            ' column B give "CREATE TABLE sample([A] DOUBLE, [B] TEXT, ", and the last two
+            ' characters are then cut and ")" is added.
             sSQL = "CREATE TABLE " & ATableName & "("
             sFields = ""
 
@@ -334,14 +346,18 @@ Public Class ExcelToStars
             da.Fill(ds)
 
             For Each col As System.Data.DataColumn In ds.Tables(0).Columns
-                sSQL = sSQL & col.ColumnName
+                ' The brackets let a column name hold spaces, punctuation or a reserved word.
+                sSQL = sSQL & "[" & col.ColumnName & "]"
                 Dim dtype As String = col.DataType.FullName
 
+                sFields = "TEXT"
                 If dtype = "System.Double" Then sFields = "DOUBLE"
+                If dtype = "System.DateTime" Then sFields = "DATETIME"
+                If dtype = "System.Boolean" Then sFields = "BIT"
 
                 ' MaxLength is -1 when the provider reports no length, so no size is written.
-                ' Otherwise a column with MaxLength 255 gets "DOUBLE(255)".
-                If col.MaxLength = -1 Then
+                ' Only a text column takes a size: one with MaxLength 255 gets "TEXT(255)".
+                If col.MaxLength = -1 Or sFields <> "TEXT" Then
                     sSQL = sSQL & " " & sFields & ", "
                 Else
                     sSQL = sSQL & " " & sFields & "(" & col.MaxLength & "), "

@@ -10,7 +10,8 @@ Imports System.Text.RegularExpressions
 '   values are all numbers is a Double column, any other a String column;
 ' - an Access database is a text file of the stand-in's own: the first line "JET TEXT DATABASE",
 '   then one line a table ("table", name, column definitions) or a row ("row", table, values),
-'   its fields separated by tabs. It takes CREATE TABLE name(column TYPE, ...) and
+'   its fields separated by tabs. It takes CREATE TABLE name(column TYPE, ...), a column name
+'   plain or in brackets and a type of Jet's, and
 '   INSERT INTO name SELECT * from [Excel 8.0;DATABASE=file;...].[sheet].
 Namespace Global.System.Data.OleDb
 
@@ -123,8 +124,8 @@ Namespace Global.System.Data.OleDb
                 Dim tableName As String = create.Groups(1).Value
                 If TableColumns(lines, tableName) IsNot Nothing Then Throw New InvalidOperationException("Table '" & tableName & "' already exists.")
                 Dim definition As New List(Of String) From {"table", tableName}
-                For Each column As String In create.Groups(2).Value.Split(","c)
-                    If Not Regex.IsMatch(column, "^\s*\w+\s+\w+(\(\d+\))?\s*$") Then Throw New InvalidOperationException("Syntax error in field definition.")
+                For Each column As String In Regex.Split(create.Groups(2).Value, ",(?![^\[]*\])")
+                    If Not Regex.IsMatch(column, "^\s*(\w+|\[[^\]]+\])\s+(TEXT|MEMO|DOUBLE|SINGLE|LONG|INTEGER|BYTE|CURRENCY|DATETIME|BIT)(\(\d+\))?\s*$", RegexOptions.IgnoreCase) Then Throw New InvalidOperationException("Syntax error in field definition.")
                     definition.Add(column.Trim)
                 Next
                 File.AppendAllText(database, String.Join(vbTab, definition.ToArray) & Environment.NewLine)
