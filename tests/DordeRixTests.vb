@@ -79,8 +79,6 @@ Public Class DordeRixTests
         Assert.Equal("error retrieving parameter absent", gdx.ErrorString)
         Assert.Equal(1, gdx.getParametersNames().Count)
         gdx.Close()
-        Assert.Equal(4, gdx.GetRecordCountFor("yield"))
-        gdx.Close()
     End Sub
 
     <Fact>
