@@ -92,5 +92,9 @@ Public Class ExcelToStarsTests
         Dim header As String = Path.Combine(_data, "header.xls")
         Assert.Equal("Transport " & header & " to Stars failed.", Transport(header, Path.Combine(_data, "sample.xls"), _files.Folder, "stars.mdb"))
         Assert.DoesNotContain("table" & vbTab & "sample", File.ReadAllText(Path.Combine(_files.Folder, "stars.mdb")))
+
+        Dim notExcel As String = _files.Write("text.xls", "not a workbook")
+        Assert.StartsWith("Transport " & notExcel & " to Stars failed, error: ", Transport(notExcel, Path.Combine(_data, "sample.xls"), _files.Folder, "other.mdb"))
+        Assert.DoesNotContain("table", File.ReadAllText(Path.Combine(_files.Folder, "other.mdb")))
     End Sub
 End Class

@@ -100,7 +100,12 @@ Public Class ExcelToStars
         Dim AcExcelSheetname As String = ""
 
         'Open Excel file to find the (one) sheet name
-        AcExcelSheetname = GetSheetName(AnExcelFile)
+        Try
+            AcExcelSheetname = GetSheetName(AnExcelFile)
+        Catch exc As Exception
+            TxtError.Text = "Transport " & AnExcelFile & " to Stars failed, error: " & exc.Message
+            Exit Sub
+        End Try
 
         'Create correct table
         If CreateTable(ATablename, AnExcelFile, AcExcelSheetname) Then
