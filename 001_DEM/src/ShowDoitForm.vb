@@ -32,13 +32,14 @@ Public Class ShowDoitForm
     'Handles the PrintPage event for the PrintDocument control
     Private Sub PrintDocument1_PrintPage(ByVal sender As System.Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
         ' Draw a file, as many lines as fit on the page
+        Dim Lines As String() = TextBox1.Lines
         Using PrintFont As New Font("Arial", 10), Format As New StringFormat()
             Dim PageLines As Integer = CInt(Math.Floor(e.MarginBounds.Height / PrintFont.GetHeight(e.Graphics)))
-            Dim Count As Integer = Math.Min(PageLines, TextBox1.Lines.Length - PrintedLines)
-            e.Graphics.DrawString(String.Join(Environment.NewLine, TextBox1.Lines, PrintedLines, Count), PrintFont, Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top, Format)
+            Dim Count As Integer = Math.Min(PageLines, Lines.Length - PrintedLines)
+            e.Graphics.DrawString(String.Join(Environment.NewLine, Lines, PrintedLines, Count), PrintFont, Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top, Format)
             PrintedLines += Count
         End Using
-        e.HasMorePages = PrintedLines < TextBox1.Lines.Length
+        e.HasMorePages = PrintedLines < Lines.Length
     End Sub
 
     Private Sub TextBox2_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox2.Leave
