@@ -72,14 +72,11 @@ Public Class ExcelToStars
 
         'Transport data into new Population database, use OLEDB
         FillDatabase(TxtExcelLand.Text, "population")
-        ' FillDatabase reports a failure only in TxtError, which was cleared above.
-        If TxtError.Text <> "" Then
-            Cursor.Current = System.Windows.Forms.Cursors.Default
-            Exit Sub
-        End If
 
         'Transport data into new Sample database, use OLEDB
-        FillDatabase(TxtExcelBin.Text, "sample")
+        ' FillDatabase reports a failure only in TxtError, which was cleared above, so a failed
+        ' population stops the transport here too.
+        If TxtError.Text = "" Then FillDatabase(TxtExcelBin.Text, "sample")
         If TxtError.Text <> "" Then
             Cursor.Current = System.Windows.Forms.Cursors.Default
             Exit Sub
