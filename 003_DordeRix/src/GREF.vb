@@ -183,27 +183,27 @@ Public Class GREF
     ''' </summary>
     Private Sub ProcesDeclaration(ByVal line As String, ByRef setsCompleted As Boolean)
         Dim lineItems() As String = SplitDeclarationLine(line)
-        Dim aParameterNumber As Integer = Convert.ToInt32(lineItems(0))
-        Dim aParameterType As String = lineItems(1)
+        Dim anItemNumber As Integer = Convert.ToInt32(lineItems(0))
+        Dim anItemType As String = lineItems(1)
         Dim setNameString As String = lineItems(4)
-        Select Case aParameterType
+        Select Case anItemType
             Case "0" 'Set
                 Dim g As New GREFSet
-                g.Fill(aParameterNumber, lineItems(3), lineItems(5))
+                g.Fill(anItemNumber, lineItems(3), lineItems(5))
                 ' Any value other than 1 marks the item as not used.
                 g.NotUsed = Not (Convert.ToInt32(lineItems(2)) = 1)
                 If setNameString <> "" Then
                     g.ParentName = GetParentName(setNameString)
                 End If
                 ' A repeated set number throws and ends the load.
-                Sets.Add(aParameterNumber, g)
+                Sets.Add(anItemNumber, g)
             Case "1" 'par
                 If Not setsCompleted Then
                     GetSetsBySetNames()
                     setsCompleted = True
                 End If
                 Dim p As New GREFParameter
-                p.Fill(aParameterNumber, lineItems(3), lineItems(5))
+                p.Fill(anItemNumber, lineItems(3), lineItems(5))
                 p.NotUsed = Not (Convert.ToInt32(lineItems(2)) = 1)
                 If setNameString <> "" Then
                     Dim set_names As String() = setNameString.Split(","c)
@@ -221,7 +221,7 @@ Public Class GREF
                     setsCompleted = True
                 End If
                 Dim v As New GREFVariable
-                v.Fill(aParameterNumber, lineItems(3), lineItems(5))
+                v.Fill(anItemNumber, lineItems(3), lineItems(5))
                 v.NotUsed = Not (Convert.ToInt32(lineItems(2)) = 1)
                 If setNameString <> "" Then
                     Dim set_names As String() = setNameString.Split(","c)
@@ -229,7 +229,7 @@ Public Class GREF
                         v.Sets.Add(SetsByName(aSetName))
                     Next
                 End If
-                Variables.Add(aParameterNumber, v)
+                Variables.Add(anItemNumber, v)
             Case "3" 'alias
                 'Do nothing, elements already exist
         End Select
@@ -242,7 +242,7 @@ Public Class GREF
     Private Sub ProcesSetMember(ByVal line As String)
         Dim splitLine() As String = line.Split(","c)
         Dim elementNumber As Integer = Convert.ToInt32(splitLine(1))
-        Dim parameterNumber As Integer = CInt(splitLine(0))
+        Dim setNumber As Integer = CInt(splitLine(0))
         Dim element As GREFElement
         If Elements.ContainsKey(elementNumber) Then
             element = Elements.Item(elementNumber)
@@ -253,8 +253,8 @@ Public Class GREF
         Dim elementkeyName As String = element.Name
         ' Elements are keyed by name, so a second element with the same name in a set is
         ' ignored and the first is kept.
-        If Not Sets(parameterNumber).Elements.ContainsKey(elementkeyName) Then
-            Sets(parameterNumber).Elements.Add(elementkeyName, element)
+        If Not Sets(setNumber).Elements.ContainsKey(elementkeyName) Then
+            Sets(setNumber).Elements.Add(elementkeyName, element)
         End If
     End Sub
 
