@@ -78,7 +78,7 @@ Public Class GDX
         ' from the file gives -1 and the error message.
         Dim Found As Integer = 0
         If Parameters.ContainsKey(ParameterName) Then Found = gdxdatareadstrstart(GDXPointer, Parameters(ParameterName).Id, NrOfRecords)
-        If Found = 0 Then ErrorString = "error retrieving parameter " & ParameterName.ToString()
+        If Found = 0 Then ErrorString = "error retrieving parameter " & ParameterName
         Return NrOfRecords
     End Function
 

@@ -65,12 +65,11 @@ Public Class GDXDataSet
     End Property
 
     ''' <summary>
-    ''' Loaded from the GDX data on first use. The empty dictionary is replaced at once.
+    ''' Loaded from the GDX data on first use.
     ''' </summary>
     Public ReadOnly Property AvailableParameters As Dictionary(Of String, ParameterInfo)
         Get
             If _AvailableParameters Is Nothing Then
-                _AvailableParameters = New Dictionary(Of String, ParameterInfo)
                 _AvailableParameters = GDXData.getParametersNames
             End If
             Return _AvailableParameters
@@ -115,7 +114,7 @@ Public Class GDXDataSet
         Dim param As GREFParameter = GrefDefinition.Parameters(aParameterName)
         Dim AnID As Integer
         For AnID = 0 To param.Sets.Count - 1
-            GridDataTable.Columns(AnID).ColumnName = GrefDefinition.Parameters(aParameterName).Sets(AnID).Name
+            GridDataTable.Columns(AnID).ColumnName = param.Sets(AnID).Name
         Next
     End Sub
 

@@ -8,11 +8,9 @@ Public Class ProcessHandler
         Dim result As String = ""
         aProcess = New Process
         Try
-            aProcess.StartInfo.UseShellExecute = True
             Dim startInfo As New ProcessStartInfo(AProcessName, AnArgString)
+            startInfo.UseShellExecute = True
             startInfo.WorkingDirectory = aWorkingDirectory
-            ' Replaces the StartInfo set above. A new ProcessStartInfo in .NET Framework
-            ' defaults UseShellExecute to True.
             aProcess.StartInfo = startInfo
             aProcess.Start()
             If WaitForExit Then
