@@ -6,7 +6,7 @@ Public Class GseManager
     ''' True only through the two-argument constructor, and then the DoIt XPaths below are read
     ''' without the leading "DoIt" element.
     ''' </summary>
-    Private OldDoItVersion As Object = False
+    Private OldDoItVersion As Boolean = False
     Private _CompareScenariosAL As New ArrayList
     Public Property CompareScenariosAL() As ArrayList
         Get
@@ -54,7 +54,7 @@ Public Class GseManager
 
     ReadOnly Property VersionID() As String
         Get
-            If CBool(OldDoItVersion) = True Then
+            If OldDoItVersion Then
                 Return SelectSingleNode("ScenarioInformation/Scenarios/Version_ID").InnerText
             Else
                 Return SelectSingleNode("DoIt/ScenarioInformation/Scenarios/Version_ID").InnerText
@@ -63,7 +63,7 @@ Public Class GseManager
     End Property
     ReadOnly Property BaseScenarioID() As String
         Get
-            If CBool(OldDoItVersion) = True Then
+            If OldDoItVersion Then
                 Return SelectSingleNode("ScenarioInformation/Scenarios/Scenario_ID").InnerText
             Else
                 Return SelectSingleNode("DoIt/ScenarioInformation/Scenarios/Scenario_ID").InnerText
@@ -78,14 +78,14 @@ Public Class GseManager
     End Property
 
     Public Sub New(ByVal aDoIt As String)
-        MyBase.new(aDoit)
+        MyBase.New(aDoIt)
     End Sub
     ''' <summary>
     ''' This overload also switches the DoIt layout to the old form without the "DoIt" root.
     ''' </summary>
     Public Sub New(ByVal aDoIt As String, ByVal aUserid As Integer)
         MyBase.New(aDoIt)
-        Userid = aUserId
+        UserId = aUserid
         OldDoItVersion = True
     End Sub
 
@@ -272,14 +272,11 @@ Public Class GseManager
         Dim XML As System.Xml.XmlNode
         Dim Service1 As New Leigeneral.Service1
         Dim ds As New DataSet
-        Dim CNT As Integer
-        Dim AScenario As Object
         Dim ExtraScenario As Boolean = False
         Try
             ds.ReadXml(DoitFile)
             If ds.Tables("Scenarios").Rows.Count > 1 Then ExtraScenario = True
-            CNT = 0
-            For Each AScenario In ds.Tables("Scenarios").Rows
+            For Each AScenario As DataRow In ds.Tables("Scenarios").Rows
                 Dim ACompareScenario As CompareScenario
                 If ExtraScenario = True Then
                     ACompareScenario = New CompareScenario
@@ -321,7 +318,6 @@ Public Class GseManager
                         XML = Service1.GetFile(ModelDataServerMainPath & ScenarioFile.Item("Folder").ToString & "\" & ScenarioFile.Item("FileName").ToString)
                         DordeRix.SendFiles.GetFiles(XML, ClientPath & ClientScenarioPath)
                     End If
-                    CNT += 1
                 Next
             Next
             Return ErrorMessage
@@ -351,9 +347,7 @@ Public Class GseManager
 
         Dim ErrorMessage As String = ""
         Dim sb As StringBuilder
-        Dim FileName As String
         Dim i As Integer
-        FileName = ClientPath & "dataExplorer.exe"
 
         sb = New StringBuilder
 
@@ -371,7 +365,7 @@ Public Class GseManager
         sb.Append(".gsepar")
 
         ' Editing is disabled when outputs already exist or when scenarios are being compared.
-        If File.Exists(ClientPath & "\Scenarios\" & BaseScenarioID & "_Outputs.gdx") Or CompareScenariosAL.Count > 0 Then
+        If File.Exists(ClientPath & ClientScenarioPath & BaseScenarioID & "_Outputs.gdx") Or CompareScenariosAL.Count > 0 Then
             sb.Append(" /NOEDIT")
         Else
             sb.Append(" /EDIT")
@@ -380,7 +374,7 @@ Public Class GseManager
         If CompareScenariosAL.Count > 0 Then
             ' Each line holds "ScenarioID, ShortName". The file is written and closed before the
             ' viewer starts with /gsecompare.
-            Dim SW As New System.IO.StreamWriter(ClientPath & "\Scenarios\compare.gse")
+            Dim SW As New System.IO.StreamWriter(ClientPath & ClientScenarioPath & "compare.gse")
             For i = 0 To CompareScenariosAL.Count - 1
                 SW.WriteLine(CType(CompareScenariosAL(i), CompareScenario).ScenarioID & ", " & CType(CompareScenariosAL(i), CompareScenario).Scenario_ShortName)
             Next
