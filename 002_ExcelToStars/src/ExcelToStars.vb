@@ -326,7 +326,7 @@ Public Class ExcelToStars
         Dim AcConn As OleDbConnection
 
         Dim sSQL As String
-        Dim sFields As String
+        Dim sFieldType As String
 
         strConn = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ASpreadSheet & _
                   ";Extended Properties=""Excel 8.0;HDR=Yes;"""
@@ -336,9 +336,8 @@ Public Class ExcelToStars
             ' column B give "CREATE TABLE sample([A] DOUBLE, [B] TEXT, ", and the last two
             ' characters are then cut and ")" is added.
             sSQL = "CREATE TABLE " & ATableName & "("
-            sFields = ""
 
-            Dim da As Object = New System.Data.OleDb.OleDbDataAdapter( _
+            Dim da As New OleDbDataAdapter( _
                         "select * from [" & ASheetName & "]", ExConn)
 
             Dim ds As System.Data.DataSet = New System.Data.DataSet
@@ -352,17 +351,17 @@ Public Class ExcelToStars
                 sSQL = sSQL & "[" & col.ColumnName & "]"
                 Dim dtype As String = col.DataType.FullName
 
-                sFields = "TEXT"
-                If dtype = "System.Double" Then sFields = "DOUBLE"
-                If dtype = "System.DateTime" Then sFields = "DATETIME"
-                If dtype = "System.Boolean" Then sFields = "BIT"
+                sFieldType = "TEXT"
+                If dtype = "System.Double" Then sFieldType = "DOUBLE"
+                If dtype = "System.DateTime" Then sFieldType = "DATETIME"
+                If dtype = "System.Boolean" Then sFieldType = "BIT"
 
                 ' MaxLength is -1 when the provider reports no length, so no size is written.
                 ' Only a text column takes a size: one with MaxLength 255 gets "TEXT(255)".
-                If col.MaxLength = -1 Or sFields <> "TEXT" Then
-                    sSQL = sSQL & " " & sFields & ", "
+                If col.MaxLength = -1 Or sFieldType <> "TEXT" Then
+                    sSQL = sSQL & " " & sFieldType & ", "
                 Else
-                    sSQL = sSQL & " " & sFields & "(" & col.MaxLength & "), "
+                    sSQL = sSQL & " " & sFieldType & "(" & col.MaxLength & "), "
                 End If
             Next
             'Remove last comma, add ")"
